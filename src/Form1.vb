@@ -223,7 +223,7 @@ Public Class Form1
                         ' contact raise the window only once.
                         If get_call_mae <> get_call Then
                             index1 = lotw_user_txt_ary.IndexOf(get_call)
-                            If index1 > 0 Then
+                            If index1 >= 0 Then
                                 get_call_mae = get_call
                                 Label2.Text = get_call
                                 Label2.ForeColor = Color.Blue
@@ -253,6 +253,7 @@ Public Class Form1
                                     Me.TopMost = False
                                 End If
                                 If MsgBox_show = "Yes" Then
+                                    MessageBoxEx_sub()
                                 End If
                             Else
                                 Label2.Text = get_call
@@ -285,7 +286,6 @@ Public Class Form1
                 '最小化されている場合
             Case FormWindowState.Maximized
         End Select
-        Application.Exit()
     End Sub
 
     ''' <summary>
