@@ -26,18 +26,17 @@ Public Class MessageBoxEx
         Dim box As New Form With {.Text = caption, .FormBorderStyle = FormBorderStyle.FixedDialog, .MaximizeBox = False, .MinimizeBox = False,
             .StartPosition = FormStartPosition.CenterScreen, .TopMost = True, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
         Dim panel As New FlowLayoutPanel With {.FlowDirection = FlowDirection.TopDown, .AutoSize = True, .Padding = New Padding(10)}
-        Dim label As New Label With {.Text = text, .AutoSize = True, .MinimumSize = New Size(0, 40), .TextAlign = ContentAlignment.MiddleLeft}
+        Dim message As New FlowLayoutPanel With {.AutoSize = True, .WrapContents = False}
+        Dim image As Icon = Nothing
         Select Case icon
-            Case MessageBoxIcon.Information : label.Image = SystemIcons.Information.ToBitmap()
-            Case MessageBoxIcon.Question : label.Image = SystemIcons.Question.ToBitmap()
-            Case MessageBoxIcon.Warning : label.Image = SystemIcons.Warning.ToBitmap()
-            Case MessageBoxIcon.Error : label.Image = SystemIcons.Error.ToBitmap()
+            Case MessageBoxIcon.Information : image = SystemIcons.Information
+            Case MessageBoxIcon.Question : image = SystemIcons.Question
+            Case MessageBoxIcon.Warning : image = SystemIcons.Warning
+            Case MessageBoxIcon.Error : image = SystemIcons.Error
         End Select
-        If label.Image IsNot Nothing Then
-            label.ImageAlign = ContentAlignment.MiddleLeft
-            label.Padding = New Padding(40, 0, 0, 0)
-        End If
-        panel.Controls.Add(label)
+        If image IsNot Nothing Then message.Controls.Add(New PictureBox With {.Image = image.ToBitmap(), .SizeMode = PictureBoxSizeMode.AutoSize})
+        message.Controls.Add(New Label With {.Text = text, .AutoSize = True, .Anchor = AnchorStyles.Left})
+        panel.Controls.Add(message)
         Dim row As New FlowLayoutPanel With {.AutoSize = True, .Anchor = AnchorStyles.Right}
         For Each result In results
             Dim button As New Button With {.Text = result.ToString(), .DialogResult = result}
