@@ -51,13 +51,25 @@ Public Class Form1Tests
         File.WriteAllLines(dir & "qso.txt", {"", callsign, "26/12/15", time, "59", "59", "7", "SSB", "100110", "PM95", "J", "Taro", "Tokyo", "", ""})
     End Sub
 
-    Private Shared Function WaitFor(ByVal done As Func(Of Boolean)) As Boolean
+    Private Shared Function WaitFor(ByVal done As Func(Of Boolean), Optional ByVal ms As Integer = 10000) As Boolean
         Dim watch = Stopwatch.StartNew()
-        Do Until done() OrElse watch.ElapsedMilliseconds > 10000
+        Do Until done() OrElse watch.ElapsedMilliseconds > ms
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
         Return done()
+    End Function
+
+    ' Every 100 ms, hands each open form other than Form1, a message box, to seen.
+    Private Shared Function Watch(ByVal seen As Action(Of Form)) As Timer
+        Dim watcher As New Timer With {.Interval = 100}
+        AddHandler watcher.Tick, Sub()
+                                     For Each box In Application.OpenForms.OfType(Of Form).Where(Function(f) TypeOf f IsNot Form1).ToList()
+                                         seen(box)
+                                     Next
+                                 End Sub
+        watcher.Start()
+        Return watcher
     End Function
 
     ' Application.Exit leaves the calling thread's message loop ended, as at the program's end, so a
@@ -116,15 +128,13 @@ Public Class Form1Tests
         Dim box As Form = Nothing
         Dim form As Form1 = Nothing
         OnOwnThread(Sub()
-                        Dim closer As New Timer With {.Interval = 100}
-                        AddHandler closer.Tick, Sub()
-                                                    box = Application.OpenForms.OfType(Of Form).FirstOrDefault(Function(f) TypeOf f IsNot Form1)
-                                                    If box IsNot Nothing Then closer.Stop() : box.Close()
-                                                End Sub
-                        closer.Start()
-                        form = Start()
-                        WaitFor(Function() form.IsDisposed)
-                        closer.Dispose()
+                        Using closer = Watch(Sub(f)
+                                                 box = f
+                                                 f.Close()
+                                             End Sub)
+                            form = Start()
+                            WaitFor(Function() form.IsDisposed)
+                        End Using
                     End Sub)
         Assert.NotNull(box)
         Assert.True(form.IsDisposed)
@@ -150,7 +160,7 @@ Public Class Form1Tests
         Assert.True(WaitFor(Function() form.Label2.Text = "JR2QQQ"))
         Assert.Equal("", form.Label3.Text)
         Logged("JA1ABC", "12:00")
-        Assert.False(WaitFor(Function() form.Label2.Text <> "JR2QQQ"))
+        Assert.False(WaitFor(Function() form.Label2.Text <> "JR2QQQ", 3000))
         Logged("", "12:00J")
         Assert.True(WaitFor(Function() form.Label2.Text = ""))
         Assert.Equal(Color.Black, form.Label2.ForeColor)
@@ -201,16 +211,10 @@ Public Class Form1Tests
         Installed("MsgBox_show=Yes")
         Logged("JA1ABC", "12:00J")
         Dim caption As String = Nothing
-        Dim watcher As New Timer With {.Interval = 100}
-        AddHandler watcher.Tick, Sub()
-                                     For Each box In Application.OpenForms.OfType(Of Form).Where(Function(f) TypeOf f IsNot Form1)
-                                         caption = box.Text
-                                     Next
-                                 End Sub
-        watcher.Start()
-        Start()
-        Assert.True(WaitFor(Function() caption IsNot Nothing))
-        watcher.Stop()
+        Using watcher = Watch(Sub(f) caption = f.Text)
+            Start()
+            Assert.True(WaitFor(Function() caption IsNot Nothing))
+        End Using
         Assert.Equal("JA1ABC　は ＬｏＴＷ　Ｕｓｅｒです。", caption)
         Assert.True(WaitFor(Function() Application.OpenForms.Count = 1))
     End Sub
