@@ -2,6 +2,7 @@
 # Installs what is missing, builds the program, its tests and the user32 stand-in, and runs the tests
 # under Xvfb, with a window manager, against the LoTW list stand-in on 127.0.0.1.
 set -e
+export DEBIAN_FRONTEND=noninteractive
 cd "$(dirname "$0")/.."
 if ! command -v mono >/dev/null || ! command -v Xvfb >/dev/null || ! command -v openbox >/dev/null; then
     apt-get update && apt-get install -y mono-complete xvfb xauth openbox
