@@ -62,7 +62,7 @@ Public Class Form1
         If System.IO.File.Exists(strPath & "Check_LoTW_User.ini") = True Then '設定ファイルがある場合
             load_ini_file()
             update_lotw_user_date_mae = update_lotw_user_date
-            If (get_ver = "") Or Val(get_ver) * 100 < 2 Then    'ver 1.2 以前の場合
+            If (get_ver = "") Or Val(get_ver) * 100 <= 120 Then    'ver 1.2 以前の場合
                 Dim iniPath As String = strPath & "Check_LoTW_User.ini"
                 If System.IO.File.Exists(iniPath) Then
                     Dim fi = New System.IO.FileInfo(iniPath)
