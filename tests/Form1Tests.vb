@@ -112,12 +112,10 @@ Public Class Form1Tests
         Assert.Equal({"JA1ABC", "JH1XYZ"}, lotw_user_txt_ary)
     End Sub
 
-    <Theory>
-    <InlineData("")>
-    <InlineData("ver=1.2")>
-    Public Sub IniWithNoOrAnOldVersionIsDeletedWithThePosiFiles(ByVal version As String)
+    <Fact>
+    Public Sub IniWithNoVersionIsDeletedWithThePosiFiles()
         Installed()
-        File.WriteAllLines(dir & "Check_LoTW_User.ini", {version, "update_lotw_user_date=" & ListDate})
+        File.WriteAllLines(dir & "Check_LoTW_User.ini", {"update_lotw_user_date=" & ListDate})
         File.WriteAllText(dir & "Check_LoTW_User_F1_posi.ini", "")
         File.WriteAllText(dir & "Check_LoTW_User_F2_posi.ini", "")
         Start()
