@@ -237,9 +237,7 @@ Public Class Form1
                                     Me.TopMost = True
                                     Me.WindowState = FormWindowState.Normal
                                     Me.Refresh()
-                                    Dim _a_timer_Lap_Timer = System.Diagnostics.Stopwatch.StartNew()
                                     Threading.Thread.Sleep(2000)
-                                    _a_timer_Lap_Timer.Stop()
                                     Me.WindowState = FormWindowState.Minimized
                                     Me.TopMost = False
                                 Else
@@ -247,9 +245,7 @@ Public Class Form1
                                     ' DoEvents lets the TopMost change and the new label text
                                     ' appear before the thread blocks for 2 seconds.
                                     Application.DoEvents()
-                                    Dim _b_timer_Lap_Timer = System.Diagnostics.Stopwatch.StartNew()
                                     Threading.Thread.Sleep(2000)
-                                    _b_timer_Lap_Timer.Stop()
                                     Me.TopMost = False
                                 End If
                                 If MsgBox_show = "Yes" Then
